@@ -1,5 +1,3 @@
-Imports System.IO.Ports
-
 Public Class FrmMainTests
 
     Private Shared Function Member(Of T)(ByVal form As frmMain, ByVal name As String) As T
@@ -28,13 +26,17 @@ Public Class FrmMainTests
         Return text
     End Function
 
+    Private Shared Sub Connect(ByVal form As frmMain, ByVal device As Device)
+        form.lbSerialPort.SelectedItem = device.Port
+        form.btnConnect.PerformClick()
+    End Sub
+
     ''' <summary>
     ''' Connects the shown form and sends frames until the values are decoded and shown.
     ''' </summary>
     Private Shared Sub Receive(ByVal form As frmMain, ByVal device As Device, ByVal value As Func(Of Integer, Integer, Integer))
         If Not Port(form).IsOpen Then
-            form.lbSerialPort.SelectedItem = device.Port
-            form.btnConnect.PerformClick()
+            Connect(form, device)
             ' The first frame after connecting lines the buffer up.
             device.Send(Device.Frame(value))
         End If
@@ -81,8 +83,7 @@ Public Class FrmMainTests
         Using form As New frmMain
             Using device As New Device()
                 form.Show()
-                form.lbSerialPort.SelectedItem = device.Port
-                form.btnConnect.PerformClick()
+                Connect(form, device)
                 Assert.True(Port(form).IsOpen)
                 Assert.True(form.Timer1.Enabled)
                 Assert.Equal("disconnect", form.btnConnect.Text)
@@ -114,8 +115,7 @@ Public Class FrmMainTests
     Public Sub BytesWithNoFrameCountADroppedPacket()
         Using device As New Device(), form As New frmMain
             form.Show()
-            form.lbSerialPort.SelectedItem = device.Port
-            form.btnConnect.PerformClick()
+            Connect(form, device)
             device.Send(New Byte(259) {})
             Assert.True(Device.WaitFor(Function() form.txtDroppedPackets.Text = "1"))
         End Using
@@ -182,8 +182,7 @@ Public Class FrmMainTests
         Using device As New Device()
             Dim form As New frmMain
             form.Show()
-            form.lbSerialPort.SelectedItem = device.Port
-            form.btnConnect.PerformClick()
+            Connect(form, device)
             form.Close()
             Assert.False(Port(form).IsOpen)
         End Using
