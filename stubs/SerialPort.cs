@@ -113,6 +113,7 @@ namespace WindowsApplication1
             }
             catch (IOException)
             {
+                // The device went away.
             }
             finally
             {

@@ -121,6 +121,7 @@ Public Class SerialPort
                 End If
             Loop
         Catch ex As IO.IOException
+            ' The device went away.
         Finally
             input.Dispose()
         End Try
