@@ -39,13 +39,20 @@ namespace WindowsApplication1
         private SerialPort _serial;
 
         /// <summary>
-        /// Handles DataReceived. ReadExisting returns whatever is currently buffered, possibly a
+        /// Handles DataReceived. The port raises it on a worker thread, so it is passed on to the
+        /// window's thread. ReadExisting returns whatever is currently buffered, possibly a
         /// partial line, decoded with the port's encoding and appended to the text area.
         /// </summary>
         private void serialin(object sender, EventArgs e)
         {
             try
             {
+                if (InvokeRequired)
+                {
+                    BeginInvoke(new EventHandler(serialin), sender, e);
+                    return;
+                }
+
                 TextBox1.Text = TextBox1.Text + serial.ReadExisting();
             }
             catch (Exception ex)

@@ -2,6 +2,7 @@ using System.Diagnostics;
 using System.IO.Ports;
 using System.Linq;
 using System.Reflection;
+using System.Threading;
 using System.Windows.Forms;
 using WindowsApplication1.My;
 using Xunit;
@@ -86,11 +87,15 @@ namespace WindowsApplication1.Tests
         {
             using var device = new Device();
             using var form = Shown(device);
+            Thread changedOn = null;
+            form.TextBox1.TextChanged += (sender, e) => changedOn = Thread.CurrentThread;
             form.Button1.PerformClick();
             device.Send("hello ");
             Assert.True(Device.WaitFor(() => form.TextBox1.Text == "hello "));
             device.Send("board");
             Assert.True(Device.WaitFor(() => form.TextBox1.Text == "hello board"));
+            // The text area is changed on the window's own thread, not on the port's.
+            Assert.Same(Thread.CurrentThread, changedOn);
         }
 
         /// <summary>
