@@ -58,8 +58,7 @@ namespace WindowsApplication1
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var exception = ex;
-                MessageBox.Show(Name + ".serialin" + exception.Message, "Exception", MessageBoxButtons.OK);
+                MessageBox.Show(Name + ".serialin" + ex.Message, "Exception", MessageBoxButtons.OK);
                 // Resets the VB Err state that SetProjectError filled in, so it does not leak past
                 // this handler.
                 ProjectData.ClearProjectError();
@@ -77,8 +76,7 @@ namespace WindowsApplication1
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var exception = ex;
-                MessageBox.Show(Name + ".indexchanged" + exception.Message, "Exception", MessageBoxButtons.OK);
+                MessageBox.Show(Name + ".indexchanged" + ex.Message, "Exception", MessageBoxButtons.OK);
                 ProjectData.ClearProjectError();
             }
         }
@@ -95,8 +93,7 @@ namespace WindowsApplication1
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var exception = ex;
-                MessageBox.Show(Name + ".updatebuttons" + exception.Message, "Exception", MessageBoxButtons.OK);
+                MessageBox.Show(Name + ".updatebuttons" + ex.Message, "Exception", MessageBoxButtons.OK);
                 ProjectData.ClearProjectError();
             }
         }
@@ -119,8 +116,7 @@ namespace WindowsApplication1
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var exception = ex;
-                MessageBox.Show(Name + ".connect" + exception.Message, "Exception", MessageBoxButtons.OK);
+                MessageBox.Show(Name + ".connect" + ex.Message, "Exception", MessageBoxButtons.OK);
                 ProjectData.ClearProjectError();
             }
         }
@@ -136,8 +132,7 @@ namespace WindowsApplication1
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var exception = ex;
-                MessageBox.Show(Name + ".sendtext" + exception.Message, "Exception", MessageBoxButtons.OK);
+                MessageBox.Show(Name + ".sendtext" + ex.Message, "Exception", MessageBoxButtons.OK);
                 ProjectData.ClearProjectError();
             }
         }
@@ -256,8 +251,7 @@ namespace WindowsApplication1
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var exception = ex;
-                MessageBox.Show(Name + ".disposed" + exception.Message, "Exception", MessageBoxButtons.OK);
+                MessageBox.Show(Name + ".disposed" + ex.Message, "Exception", MessageBoxButtons.OK);
                 ProjectData.ClearProjectError();
             }
         }
@@ -288,8 +282,7 @@ namespace WindowsApplication1
             {
                 ProjectData.SetProjectError(ex);
                 // The label reads ".disposed" here too, even though this handler runs on Load.
-                var exception = ex;
-                MessageBox.Show(Name + ".disposed" + exception.Message, "Exception", MessageBoxButtons.OK);
+                MessageBox.Show(Name + ".disposed" + ex.Message, "Exception", MessageBoxButtons.OK);
                 ProjectData.ClearProjectError();
             }
         }
