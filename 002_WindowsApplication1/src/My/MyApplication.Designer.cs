@@ -36,7 +36,7 @@ namespace WindowsApplication1.My
         [System.Diagnostics.DebuggerStepThrough()]
         protected override void OnCreateMainForm()
         {
-            MainForm = (System.Windows.Forms.Form)MyProject.Forms.Form1;
+            MainForm = MyProject.Forms.Form1;
         }
     }
 }
