@@ -3,7 +3,7 @@
         [global::Microsoft.VisualBasic.CompilerServices.DesignerGenerated()]
         public partial class Form1 : System.Windows.Forms.Form
         {
-        #region "Vhodu kontrol Windows Form Dizayncisi icindir"
+        #region "Windows Form Designer generated code"
 
         [System.Diagnostics.DebuggerNonUserCode()]
         protected override void Dispose(bool disposing)
@@ -79,6 +79,6 @@
             ResumeLayout(false);
             PerformLayout();
         }
-        #endregion "Vhodu kontrol Windows Form Dizayncisi icindir"
+        #endregion "Windows Form Designer generated code"
     }
     }
