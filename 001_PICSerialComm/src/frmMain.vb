@@ -214,11 +214,7 @@ Public Class frmMain
                     ' This maps the zero to 0 and the peak to 4095. With zero 100, peak 2100 and
                     ' raw 1100, the result is 1000 * 4095 / 2000 = 2047.5, stored as 2048. The
                     ' Integer product is at most 65535 * 4095, which fits in Int32.
-                    ScaledValues(x, y) = CType( _
-                        CType((CInt(AnalogValues(x, y)) - ZeroValues(x, y)) * 4095, _
-                            Double) _
-                            / denomenator, _
-                        Integer)
+                    ScaledValues(x, y) = CType((CInt(AnalogValues(x, y)) - ZeroValues(x, y)) * 4095 / denomenator, Integer)
                     ' If the peak is below the zero, the denominator is negative, so readings
                     ' above the zero clamp to 0.
                     If (ScaledValues(x, y) < 0) Then ScaledValues(x, y) = 0
