@@ -293,7 +293,7 @@ Public Class frmMain
                                                                {10, 80}, {30, 80}, {50, 80}, {70, 80}}
             Static emitterarray(,) As Integer = New Integer(,) {{80, 10}, {80, 30}, {80, 50}, {80, 70}, _
                                                                 {10, 0}, {30, 0}, {50, 0}, {70, 0}}
-            Static graphbackcolor As Drawing.Graphics = pnlGraph.CreateGraphics
+            Static graph As Drawing.Graphics = pnlGraph.CreateGraphics
             Static pencolor As Drawing.Pen = New Pen(Brushes.Black)
             Static hsvcolor As HSV = New HSV(0, 255, 255)
 
@@ -311,7 +311,7 @@ Public Class frmMain
                     ' The hue runs from 180 at a scaled value of 0 down to 0 at 4095.
                     hsvcolor.H = 180 - CType(ScaledValues(x, y) * 180 / 4096, Integer)
                     pencolor.Color = hsvcolor
-                    graphbackcolor.DrawLine(pencolor, ax * 3, 240 - ay * 3, bx * 3, 240 - by * 3)
+                    graph.DrawLine(pencolor, ax * 3, 240 - ay * 3, bx * 3, 240 - by * 3)
                 Next
             Next
             For x As Integer = NUMSENSORS \ 2 To NUMSENSORS - 1
@@ -322,7 +322,7 @@ Public Class frmMain
                     by = emitterarray(y, 1)
                     hsvcolor.H = 180 - CType(ScaledValues(x, y) * 180 / 4096, Integer)
                     pencolor.Color = hsvcolor
-                    graphbackcolor.DrawLine(pencolor, ax * 3, 240 - ay * 3, bx * 3, 240 - by * 3)
+                    graph.DrawLine(pencolor, ax * 3, 240 - ay * 3, bx * 3, 240 - by * 3)
                 Next
             Next
 
