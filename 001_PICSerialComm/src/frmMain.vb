@@ -120,12 +120,12 @@ Public Class frmMain
         Dim newindex As Integer
         Try
             Static flagbyte As Byte = &H73
-            Static csumbyte As Byte = &H66
+            Static endbyte As Byte = &H66
 
             ' A frame is the flag byte, 128 value bytes and the end byte, so the flag sits 129
             ' bytes before the end byte.
             ReceiveBuffer(bufferindex) = byte1
-            If (byte1 = csumbyte) Then
+            If (byte1 = endbyte) Then
                 ' A frame is matched only when its end byte is past index 129, so the flag must be
                 ' at index 1 or later. After a frame the index becomes 1, which puts the next flag
                 ' at 1 and its end byte at 130.
